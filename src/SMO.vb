@@ -69,7 +69,6 @@ Public Class SMO
     Public Event GetAvailableSQLServersCompleted(ByVal serverList As Object, ByVal errorMesage As String)
     Private Sub bckWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
         If e.Error IsNot Nothing Then
-            MsgBox("ErroR!")
             ' The message and the stack trace are joined with no separator between them.
             RaiseEvent GetAvailableSQLServersCompleted(Nothing, e.Error.Message & e.Error.StackTrace)
         Else

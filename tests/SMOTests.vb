@@ -37,5 +37,12 @@ Public Class SMOTests
         Assert.True(done.WaitOne(30000))
         Assert.Null(errorText)
         Assert.Contains(CType(result, ServerStructure()), Function(s) s.Name = "localhost")
+        done.Reset()
+        Environment.SetEnvironmentVariable("SQL_SERVERS", ";")
+        Smo.BeginGetAvailableSQLServers()
+        Dim raised As Boolean = done.WaitOne(30000)
+        Environment.SetEnvironmentVariable("SQL_SERVERS", Nothing)
+        Assert.True(raised)
+        Assert.StartsWith("Host can't be null", errorText)
     End Sub
 End Class
