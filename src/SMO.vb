@@ -92,8 +92,6 @@ Public Class SMO
             ' showSystemDatabases is False.
             If showSystemDatabases = False And Db.IsSystemObject = True Then
                 Continue For
-            Else
-
             End If
             lstDBs.Add(Db.Name)
         Next
