@@ -103,9 +103,7 @@ Public Class SMO
 
 
         ' A connection built from the name alone uses Windows authentication.
-        Dim srvCon As New ServerConnection(servername)
-
-        Return GetDataBasesOfServer(srvCon, showSystemDatabases)
+        Return GetDataBasesOfServer(New ServerConnection(servername), showSystemDatabases)
 
     End Function
 
@@ -113,9 +111,7 @@ Public Class SMO
 
 
         ' This connection signs in with the given server login instead of Windows authentication.
-        Dim srvCon As New ServerConnection(servername, userName, password)
-
-        Return GetDataBasesOfServer(srvCon, showSystemDatabases)
+        Return GetDataBasesOfServer(New ServerConnection(servername, userName, password), showSystemDatabases)
 
     End Function
     Public Sub Dispose() Implements IDisposable.Dispose
